@@ -90,7 +90,7 @@ Public Class clsSerialDevice
     ''' Reading is destructive: the codec's pieces are joined in collection order and then removed,
     ''' so a second read returns nothing new. The parameter hides the intIndex field.
     ''' </summary>
-    Public ReadOnly Property strBuffer(ByVal intIndex As Integer) As String
+    Public ReadOnly Property strBuffer(ByVal intIndex As Integer) As String Implements ICommunicator.Item
         Get
             Dim DataElHolder As DataElement
             Dim intIdx As Integer

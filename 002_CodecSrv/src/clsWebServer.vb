@@ -797,7 +797,7 @@ Friend Class clsWebServer
         Dim strAuthentIP As ModData.structAuthIP
         Dim boolFound As Boolean
         Dim usHolder As ModData.structUser
-        Dim i As Long
+        Dim i As Integer
 
         For Each usHolder In collUsers
             If LCase(usHolder.Name) = LCase(strUserName) Then

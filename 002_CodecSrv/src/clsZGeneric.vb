@@ -96,7 +96,7 @@ Friend Class clsZGeneric
 
     End Sub
 
-    Friend Property collPendingCommands() As Collection
+    Friend Property collPendingCommands() As Collection Implements ICodec.collPendingCommands
         Get
             ' Returns the same collection object, not a copy. The setter swaps in the caller's
             ' collection.
@@ -107,19 +107,19 @@ Friend Class clsZGeneric
         End Set
     End Property
 
-    Friend ReadOnly Property WebPageName() As String
+    Friend ReadOnly Property WebPageName() As String Implements ICodec.WebPageName
         Get
             WebPageName = strWebPageName
         End Get
     End Property
 
-    Friend ReadOnly Property StatCodec() As clsCodecStat
+    Friend ReadOnly Property StatCodec() As clsCodecStat Implements ICodec.StatCodec
         Get
             StatCodec = CodecStatus
         End Get
     End Property
 
-    Friend Property Name() As String
+    Friend Property Name() As String Implements ICodec.Name
         Get
             Name = strCodecName
         End Get
@@ -128,7 +128,7 @@ Friend Class clsZGeneric
         End Set
     End Property
 
-    Friend Property ChainIndex() As Integer
+    Friend Property ChainIndex() As Integer Implements ICodec.ChainIndex
         Get
             ChainIndex = intChainInstance
         End Get

@@ -13,6 +13,7 @@ Public Module modData
         Sub Disconnect()
         Sub SendData(ByVal strData As String)
         Sub AnalyzeReceivedData()
+        ReadOnly Property Item(ByVal intIndex As Integer) As String
     End Interface
 
     Friend Interface ICodec
@@ -32,6 +33,11 @@ Public Module modData
         Sub RemoveServerAutodial(ByVal strParam As String)
         Sub DialServerAutodial(ByVal strParam As String)
         Sub Destroy()
+        Property Name() As String
+        ReadOnly Property WebPageName() As String
+        ReadOnly Property StatCodec() As clsCodecStat
+        Property ChainIndex() As Integer
+        Property collPendingCommands() As Collection
     End Interface
 
     Friend Enum enumAutoDialListType
@@ -155,7 +161,7 @@ Public Module modData
 
         If collActiveConnections.Count > 0 Then
             For Each serCheck In collActiveConnections
-                With CObj(serCheck).CommSettings
+                With CType(serCheck, clsSerialDevice).CommSettings
                     If .intConnection = ConnDetails.intConnection Then
                         If .intPort = ConnDetails.intPort Then
                             If .strSettings = ConnDetails.strSettings Then
@@ -263,7 +269,7 @@ Public Module modData
                         End With
                         Codec = New clsZMilano
                         Codec.Initialize(ConnInfo, CInt(strArray(5)))
-                        CObj(Codec).Name = strArray(0)
+                        Codec.Name = strArray(0)
                         collCodecs.Add(Codec)
                     Case enumCodecs.enmelUnknown
                     Case enumCodecs.enmelZephyrClassic
