@@ -18,6 +18,7 @@ Public Class frmStart
         Else
             Dim frmLicenseBox As New frmLicense
             frmLicenseBox.ShowDialog()
+            frmLicenseBox.Dispose()
             If boolclsLicense = False Then
                 Me.Close()
                 Exit Sub
@@ -95,6 +96,7 @@ Public Class frmStart
         Dim frmEdit As New frmCodecEdit
         frmEdit.intIndex = -1
         frmEdit.ShowDialog()
+        frmEdit.Dispose()
     End Sub
 
     Private Sub butEditCodec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butEditCodec.Click
@@ -111,6 +113,7 @@ Public Class frmStart
         frmEdit.intIndex = itemValue.Index
         frmEdit.CodecData = CodecHolder
         frmEdit.ShowDialog()
+        frmEdit.Dispose()
     End Sub
 
     Private Sub butRemoveCodec_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butRemoveCodec.Click
@@ -123,6 +126,7 @@ Public Class frmStart
         Dim frmEdit As New frmUserEdit
         frmEdit.intIndex = -1
         frmEdit.ShowDialog()
+        frmEdit.Dispose()
     End Sub
 
     Private Sub butEditUser_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butEditUser.Click
@@ -143,6 +147,7 @@ Public Class frmStart
         frmEdit.intIndex = itemValue.Index
         frmEdit.UserData = UserHolder
         frmEdit.ShowDialog()
+        frmEdit.Dispose()
     End Sub
 
     Private Sub butRemoveUser_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butRemoveUser.Click
