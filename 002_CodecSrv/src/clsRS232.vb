@@ -111,11 +111,11 @@ Public Class clsRS232
 
                 ' currently set with intial parameters
                 lDCB.BaudRate = intBaudRate
-                lDCB.ByteSize = 8
-                lDCB.Parity = enumDataParity.Parity_None
+                lDCB.ByteSize = intDataBit
+                lDCB.Parity = enmParity
                 ' In the DCB coding noted on the structure, 0 means one stop bit, 1 means 1.5 and
                 ' 2 means two.
-                lDCB.StopBits = 0
+                lDCB.StopBits = If(enmStopBit = enumDataStopBit.StopBit_2, 2, 0)
                 ' The API expects DCBlength to hold the structure size. Marshal.SizeOf gives the
                 ' packed size, 28 bytes for this layout.
                 lDCB.DCBlength = Marshal.SizeOf(lDCB)
@@ -290,6 +290,7 @@ Public Class clsRS232
                     End If
 
                     'Reset OverLapped Data
+                    lReadWrite = CloseHandle(lOver.hEvent)
                     lOver = Nothing
                     lReadWrite = SetCommMask(intHndlComPort, lEvent)
 
@@ -329,7 +330,7 @@ Public Class clsRS232
     ''' <summary>
     ''' Asks the worker to exit through ReadWriteThreadCancel. It polls without sleeping until
     ''' DateDiff reports more than 4 seconds since the start, and aborts the thread if it is still
-    ''' alive.
+    ''' alive, clearing the flags that the aborted worker no longer clears itself.
     ''' </summary>
     Private Sub StopReadWrite()
 
@@ -345,6 +346,10 @@ Public Class clsRS232
         End While
 
         thrdReadWrite.Abort()
+        ReadWriteThreadIsAlive = False
+        ReadWriteThreadCancel = False
+        boolCommandInProgress = False
+        boolWriteThreadOpen = False
 
     End Sub
     ''' <summary>
@@ -437,12 +442,15 @@ Public Class clsRS232
     ''' <summary>
     ''' Issues an overlapped ReadFile for Bytes2Read bytes using the shared ReadOSEvent. It returns
     ''' the byte count, or -1 on error, timeout or zero bytes on the pending path. Received bytes
-    ''' are appended to strReceiveBuffer as characters. Throws if the port is closed.
+    ''' are appended to strReceiveBuffer as characters. Throws if the port is closed. The buffer is
+    ''' pinned and the OVERLAPPED lives in unmanaged memory until the read is over, and a read still
+    ''' pending at the timeout is cancelled and collected before the next one starts.
     ''' </summary>
     Private Function OverLappedRead(ByVal Bytes2Read As Integer) As Integer
 
         Dim lReadWrite As Integer, lReturn As Integer
         Dim lErr As Integer, lReadCount As Integer, lRead As Integer
+        Dim hBuffer As GCHandle
 
         If intHndlComPort = -1 Then
             Throw New ApplicationException("Please initialize and open port before attempting to read Data")
@@ -454,10 +462,11 @@ Public Class clsRS232
             lReadWrite = ResetEvent(ReadOSEvent.hEvent)
 
             Dim abBuffer(0 To (Bytes2Read - 1)) As Byte
+            hBuffer = GCHandle.Alloc(abBuffer, GCHandleType.Pinned)
 
             ' A non-zero return means the read finished at once, with lReadCount already set;
             ' control then skips to the append at the end.
-            lReturn = ReadFile(intHndlComPort, abBuffer, Bytes2Read, lReadCount, ReadOSEvent)
+            lReturn = ReadFile(intHndlComPort, hBuffer.AddrOfPinnedObject, Bytes2Read, lReadCount, pReadOverlapped)
             If lReturn = 0 Then
                 lErr = GetLastError
                 If lErr <> ERROR_IO_PENDING Then
@@ -468,8 +477,10 @@ Public Class clsRS232
                 lReturn = WaitForSingleObject(ReadOSEvent.hEvent, 100)
                 Select Case lReturn
                     Case WAIT_TIMEOUT
-                        'Haven't received any data yet
-                        Return -1
+                        'Haven't received any data yet; a byte that came in meanwhile drops through
+                        lReturn = CancelIo(intHndlComPort)
+                        lReturn = GetOverlappedResult(intHndlComPort, pReadOverlapped, lReadCount, 1)
+                        If lReadCount = 0 Then Return -1
                     Case WAIT_OBJECT_0
                         'Have gotten some data, drop through
                     Case Else
@@ -477,7 +488,7 @@ Public Class clsRS232
                 End Select
 
                 'All meaningful data read
-                lReturn = GetOverlappedResult(intHndlComPort, ReadOSEvent, lReadCount, 0)
+                lReturn = GetOverlappedResult(intHndlComPort, pReadOverlapped, lReadCount, 0)
 
                 'Did GetOverlappedResult fail?
                 If lReturn = 0 Then
@@ -489,29 +500,36 @@ Public Class clsRS232
                 End If
                 ' Chr maps each byte through the system ANSI code page. Byte values above 127 may
                 ' therefore become characters that differ from a Latin-1 reading.
-                For Each bytX As Byte In abBuffer
-                    strReceiveBuffer = strReceiveBuffer & Chr(bytX)
-                Next bytX
+                SyncLock Me
+                    For Each bytX As Byte In abBuffer
+                        strReceiveBuffer = strReceiveBuffer & Chr(bytX)
+                    Next bytX
+                End SyncLock
                 Return lReadCount
             End If
 
-            For Each bytX As Byte In abBuffer
-                strReceiveBuffer = strReceiveBuffer & Chr(bytX)
-            Next bytX
+            SyncLock Me
+                For Each bytX As Byte In abBuffer
+                    strReceiveBuffer = strReceiveBuffer & Chr(bytX)
+                Next bytX
+            End SyncLock
 
             Return lReadCount
 
         Catch Exp As Exception
             ' Any exception here reaches ReadAllData wrapped with a "Read Error: " prefix.
             Throw New ApplicationException("Read Error: " & Exp.Message, Exp)
+        Finally
+            If hBuffer.IsAllocated Then hBuffer.Free()
         End Try
 
     End Function
     ''' <summary>
     ''' Turns the string into bytes with Asc, one byte per character. For example, "AT" &amp; vbCr
     ''' becomes {65, 84, 13}. The array is queued, and the worker is signalled only if no WriteAll
-    ''' pass is pending. A character whose Asc value exceeds 255 makes the Byte assignment throw
-    ''' OverflowException. An empty string queues an empty array.
+    ''' pass is pending; both happen under the lock WriteAll takes to end its pass. A character
+    ''' whose Asc value exceeds 255 makes the Byte assignment throw OverflowException. An empty
+    ''' string queues an empty array.
     ''' </summary>
     Private Sub SendData(ByVal strData As String)
 
@@ -525,19 +543,21 @@ Public Class clsRS232
             abBuffer(lCtr) = Asc(strBuffer(lCtr))
         Next lCtr
 
-        'Add to collection for sending
-        collToWrite.Add(abBuffer, Nothing, Nothing, Nothing)
+        SyncLock Me
+            'Add to collection for sending
+            collToWrite.Add(abBuffer, Nothing, Nothing, Nothing)
 
-        'If a sending thread hasn't started, start one
-        If boolWriteThreadOpen = False Then
-            Try
-                'Signal write operation
-                boolWriteFlag = True
-            Catch ex As Exception
-                Throw New ApplicationException(ex.Message)
-            End Try
-            boolWriteThreadOpen = True
-        End If
+            'If a sending thread hasn't started, start one
+            If boolWriteThreadOpen = False Then
+                Try
+                    'Signal write operation
+                    boolWriteFlag = True
+                Catch ex As Exception
+                    Throw New ApplicationException(ex.Message)
+                End Try
+                boolWriteThreadOpen = True
+            End If
+        End SyncLock
 
     End Sub
     ''' <summary>
@@ -578,14 +598,19 @@ Public Class clsRS232
             ' so Count is 0 here. Skipping Remove then ends the loop, and every remaining queued
             ' item is discarded.
             If collToWrite.Count > 0 Then
-                'Potential for event interruption (lost characters)! (?)
-                collToWrite.Remove(1)
+                SyncLock Me
+                    collToWrite.Remove(1)
+                End SyncLock
             End If
 
         End While
 
-        ' Clearing this lets the next SendData signal a new write pass.
-        boolWriteThreadOpen = False
+        ' Clearing this lets the next SendData signal a new write pass. Under SendData's lock, data
+        ' queued since the loop ended raises the write flag again.
+        SyncLock Me
+            boolWriteThreadOpen = False
+            If collToWrite.Count > 0 Then boolWriteFlag = True
+        End SyncLock
         boolCommandInProgress = False
 
     End Sub
@@ -599,6 +624,7 @@ Public Class clsRS232
     Private Sub OverLappedWrite(ByVal arrayByte() As Byte)
 
         Dim lRet As Integer, lWrite As Integer, lErrors As Integer
+        Dim hBuffer As GCHandle
 
         If intHndlComPort = -1 Then
             Throw New ApplicationException("Please initialize and open port before Sending Data")
@@ -607,7 +633,9 @@ Public Class clsRS232
         Try
             lRet = ResetEvent(WriteOSEvent.hEvent)
 
-            lRet = WriteFile(intHndlComPort, arrayByte, arrayByte.Length, lWrite, WriteOSEvent)
+            ' Pinned, with the OVERLAPPED in unmanaged memory, for as long as the write may be pending
+            hBuffer = GCHandle.Alloc(arrayByte, GCHandleType.Pinned)
+            lRet = WriteFile(intHndlComPort, hBuffer.AddrOfPinnedObject, arrayByte.Length, lWrite, pWriteOverlapped)
             If lRet = 0 Then
 
                 ' Any zero return from WriteFile, whether the write is pending or has failed
@@ -636,6 +664,8 @@ Public Class clsRS232
             End If
         Catch ex As Exception
             Throw New ApplicationException("Error Writing Data")
+        Finally
+            If hBuffer.IsAllocated Then hBuffer.Free()
         End Try
 
     End Sub
@@ -779,9 +809,11 @@ Public Class clsRS232
             'Platform: All
             Dim strTemp As String
             ' Read-and-clear: each byte is returned by exactly one call, and a second call with no
-            ' new data returns "".
-            strTemp = strReceiveBuffer
-            strReceiveBuffer = ""
+            ' new data returns "". The lock keeps the worker's appends out from between the two.
+            SyncLock Me
+                strTemp = strReceiveBuffer
+                strReceiveBuffer = ""
+            End SyncLock
             Return strTemp
         End Get
     End Property
@@ -827,6 +859,13 @@ Public Class clsRS232
         If WriteOSEvent.hEvent = -1 Then
             Throw New ApplicationException("Error Creating Write Event")
         End If
+
+        ' ReadFile and WriteFile get copies in unmanaged memory, which a garbage collection never
+        ' moves while an I/O is pending.
+        pReadOverlapped = Marshal.AllocHGlobal(Marshal.SizeOf(ReadOSEvent))
+        Marshal.StructureToPtr(ReadOSEvent, pReadOverlapped, False)
+        pWriteOverlapped = Marshal.AllocHGlobal(Marshal.SizeOf(WriteOSEvent))
+        Marshal.StructureToPtr(WriteOSEvent, pWriteOverlapped, False)
     End Sub
 
 #Region " API Class info stored as private variables "
@@ -1031,6 +1070,8 @@ Public Class clsRS232
     Dim ReadWriteThreadIsAlive As Boolean
     Private WriteOSEvent As OVERLAPPED
     Private ReadOSEvent As OVERLAPPED
+    Private pWriteOverlapped As IntPtr
+    Private pReadOverlapped As IntPtr
 
 #End Region
 
@@ -1094,7 +1135,11 @@ Public Class clsRS232
     ''' bWait 0 returns the current result without blocking.
     ''' </summary>
     <DllImport("kernel32.dll", EntryPoint:="GetOverlappedResult")> _
-    Private Shared Function GetOverlappedResult(ByVal hFile As Integer, ByRef lpOverlapped As OVERLAPPED, ByRef lpNumberOfBytesTransferred As Integer, ByVal bWait As Integer) As Integer
+    Private Shared Function GetOverlappedResult(ByVal hFile As Integer, ByVal lpOverlapped As IntPtr, ByRef lpNumberOfBytesTransferred As Integer, ByVal bWait As Integer) As Integer
+    End Function
+
+    <DllImport("kernel32.dll", EntryPoint:="CancelIo")> _
+    Private Shared Function CancelIo(ByVal hFile As Integer) As Integer
     End Function
 
     <DllImport("kernel32.dll", EntryPoint:="PurgeComm")> _
@@ -1102,7 +1147,7 @@ Public Class clsRS232
     End Function
 
     <DllImport("kernel32.dll", EntryPoint:="ReadFile")> _
-    Private Shared Function ReadFile(ByVal hFile As Integer, ByVal Buffer() As Byte, ByVal nNumberOfBytesToRead As Integer, ByRef lpNumberOfBytesRead As Integer, ByRef lpOverlapped As OVERLAPPED) As Integer
+    Private Shared Function ReadFile(ByVal hFile As Integer, ByVal Buffer As IntPtr, ByVal nNumberOfBytesToRead As Integer, ByRef lpNumberOfBytesRead As Integer, ByVal lpOverlapped As IntPtr) As Integer
     End Function
 
     <DllImport("kernel32.dll", EntryPoint:="SetCommTimeouts")> _
@@ -1134,7 +1179,7 @@ Public Class clsRS232
     End Function
 
     <DllImport("kernel32.dll", EntryPoint:="WriteFile")> _
-    Private Shared Function WriteFile(ByVal hFile As Integer, ByVal Buffer() As Byte, ByVal nNumberOfBytesToWrite As Integer, ByRef lpNumberOfBytesWritten As Integer, ByRef lpOverlapped As OVERLAPPED) As Integer
+    Private Shared Function WriteFile(ByVal hFile As Integer, ByVal Buffer As IntPtr, ByVal nNumberOfBytesToWrite As Integer, ByRef lpNumberOfBytesWritten As Integer, ByVal lpOverlapped As IntPtr) As Integer
     End Function
 
     <DllImport("kernel32.dll", EntryPoint:="ResetEvent")> _

@@ -22,6 +22,26 @@ Public Class SerialLineTests
             Port.PortOpen = False
             Assert.False(Port.PortOpen)
 
+            ' A line whose far end never reads keeps the worker writing past the four seconds the close
+            ' waits; the port then opens again with a worker of its own.
+            Dim strDeadLine As String = Path.Combine(Line.strFolder, "dead")
+            Dim procDeadLine As Process = Process.Start(New ProcessStartInfo("python3", "-c ""import os, pty, time; m, s = pty.openpty(); os.symlink(os.ttyname(s), '" & strDeadLine & "'); time.sleep(30)""") With {.UseShellExecute = False})
+            Assert.True(ServiceFixture.WaitFor(Function() File.Exists(strDeadLine)))
+            Environment.SetEnvironmentVariable("COM2", strDeadLine)
+            Port.CommPort = 2
+            Port.PortOpen = True
+            Port.OutPut = New String("x"c, 1000000)
+            Threading.Thread.Sleep(500)
+            Port.PortOpen = False
+            procDeadLine.Kill()
+            Threading.Thread.Sleep(500)
+            strReceived = ""
+            Port.CommPort = 1
+            Port.PortOpen = True
+            Port.OutPut = ChrW(2) & "001000000" & ChrW(3)
+            Assert.True(ServiceFixture.WaitFor(Function() strReceived.EndsWith(ChrW(3)), 10))
+            Port.PortOpen = False
+
             Port.CommPort = 2
             Environment.SetEnvironmentVariable("COM2", Path.Combine(Line.strFolder, "none"))
             Assert.Equal("Port Open Failed: CreateFile API Failed - Port may not exist!", Assert.Throws(Of ApplicationException)(Sub() Port.PortOpen = True).Message)
