@@ -60,8 +60,8 @@ Public Class ServiceCodecSrv
 #End Region
 
     ''' <summary>
-    ''' The arguments from the start request are passed through unchanged. Errors are handled inside
-    ''' ServiceStart, so they do not surface here.
+    ''' The arguments from the start request are passed through unchanged. An error in ServiceStart
+    ''' surfaces here, and the service host then reports that the service failed to start.
     ''' </summary>
     Protected Overrides Sub OnStart(ByVal args() As String)
         ServiceStart(args)

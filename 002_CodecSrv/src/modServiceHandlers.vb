@@ -4,7 +4,8 @@ Module modServiceHandlers
     ''' Runs once when the service starts, and the steps must stay in this order: the licence check
     ''' sets the demo flag, the registry supplies the config folder, then the collections, system,
     ''' timers, auto lists and web server are built. Any error jumps to the handler below, which
-    ''' only shows Err.Description in a message box, so every step after the failing one is skipped.
+    ''' throws it on to the service host, so the service fails to start instead of running without
+    ''' the steps after the failing one.
     ''' </summary>
     Friend Sub ServiceStart(ByVal args() As String)
         On Error GoTo Handleboolirr
@@ -63,7 +64,7 @@ Module modServiceHandlers
         ClientMaster = New clsWebServer
         Exit Sub
 Handleboolirr:
-        MsgBox(Err.Description)
+        Throw Err.GetException()
     End Sub
 
     ''' <summary>

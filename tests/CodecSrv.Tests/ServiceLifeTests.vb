@@ -58,6 +58,16 @@ Public Class ServiceLifeTests
     End Sub
 
     <Fact>
+    Public Sub AStartThatFailsIsReportedAndServesNothing()
+        Using Service As New ServiceFixture
+            File.WriteAllText(Path.Combine(Service.strFolder, "Codecs.txt"), "Studio1" & vbTab & "X" & vbTab & "0" & vbTab & "1" & vbTab & "19200,N,8,1" & vbTab & "1")
+
+            Assert.Throws(Of AggregateException)(Function() Threading.Tasks.Task.Run(Sub() ServiceStart(Nothing)).Wait(10000))
+            Assert.False(WebServerAnswers(Service))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DemoModeWarnsAndStopsTheServiceWhenItsTimeIsUp()
         Using Service As New ServiceFixture
             Service.Start()
