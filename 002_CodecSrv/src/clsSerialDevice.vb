@@ -64,8 +64,8 @@ Public Class clsSerialDevice
     End Sub
 
     ''' <summary>
-    ''' Setting this only replaces Commdata; the port keeps the settings applied in the constructor,
-    ''' because SetSerialPort is not called again.
+    ''' Setting this replaces Commdata and hands its port, settings and event character to the
+    ''' port, which uses them when it next opens.
     ''' </summary>
     Friend Property CommSettings() As clsConnection
         Get
@@ -73,6 +73,7 @@ Public Class clsSerialDevice
         End Get
         Set(ByVal Value As clsConnection)
             Commdata = Value
+            SetSerialPort()
         End Set
 
     End Property

@@ -35,14 +35,19 @@ Public Class clsStatusCount
 
     Private Sub timStatus_Tick(ByVal Sender As Object, ByVal e As Timers.ElapsedEventArgs) Handles timStatus.Elapsed
 
-        lngIncreasing += 1
-        ' Wraps after the last codec; with three codecs the ticks visit 1, 2, 3, 1. An empty
-        ' collCodecs still yields 1, and the lookup then fails.
-        If lngIncreasing > modData.collCodecs.Count Then lngIncreasing = 1
+        Dim lngIndex As Long
+        ' Ticks on pool threads may overlap, so each takes its own index under the lock.
+        SyncLock Me
+            lngIncreasing += 1
+            ' Wraps after the last codec; with three codecs the ticks visit 1, 2, 3, 1. An empty
+            ' collCodecs still yields 1, and the lookup then fails.
+            If lngIncreasing > modData.collCodecs.Count Then lngIncreasing = 1
+            lngIndex = lngIncreasing
+        End SyncLock
 
         ' The boxed number is a non-string index, so Collection looks the codec up by position,
         ' not by key.
-        Dim objCodecInfo As ICodec = CType(collCodecs(CType(lngIncreasing, Object)), ICodec)
+        Dim objCodecInfo As ICodec = CType(collCodecs(CType(lngIndex, Object)), ICodec)
         objCodecInfo.IncreaseStatCount(10)
 
     End Sub

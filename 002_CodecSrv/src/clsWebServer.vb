@@ -95,7 +95,7 @@ Friend Class clsWebServer
 
             intPostEndPos = InStr(strData, ControlChars.CrLf + ControlChars.CrLf)
             strData2 = strData.Substring(intPostEndPos + 3)
-            If strData2.Substring(Len(strData2) - 2) = ControlChars.CrLf Then strData2 = strData2.Substring(0, Len(strData2) - 2)
+            If strData2.EndsWith(ControlChars.CrLf) Then strData2 = strData2.Substring(0, Len(strData2) - 2)
             strData2 = Replace(strData2, "%2F", "/", , , vbTextCompare)
             strData2 = Replace(strData2, "%20", " ", , , vbTextCompare)
             strData2 = Replace(strData2, "+", " ", , , vbTextCompare)
@@ -309,16 +309,20 @@ Friend Class clsWebServer
                         strPath = Replace(strPath, "%20", " ")
                         strPath = MasterWebPath + strPath
 
-                        If (LCase(strPath.Substring(Len(strPath) - 4)) = ".htm" Or LCase(strPath.Substring(Len(strPath) - 5)) = ".html") Then
-                            GetPage(strPath, strPageData)
-                            ReplaceDataInPage(strPageData, Usercodec, strFileName, InputIPAddress.ToString)
-                            strPageData = Replace(strPageData, "***EditPending***", strDataValue, , , vbTextCompare)
-                            If LCase(strPath) = LCase(MasterWebPath) + "statdata.htm" Then AppendErrorMessages(InputIPAddress.ToString, strPageData)
-                            Winsock1.SendData(strPageData, sockHandler)
-                        Else
-                            GetPage(strPath, byteData)
-                            Winsock1.SendData(byteData, sockHandler)
-                        End If
+                        Try
+                            If (LCase(strPath.Substring(Len(strPath) - 4)) = ".htm" Or LCase(strPath.Substring(Len(strPath) - 5)) = ".html") Then
+                                GetPage(strPath, strPageData)
+                                ReplaceDataInPage(strPageData, Usercodec, strFileName, InputIPAddress.ToString)
+                                strPageData = Replace(strPageData, "***EditPending***", Net.WebUtility.HtmlEncode(strDataValue), , , vbTextCompare)
+                                If LCase(strPath) = LCase(MasterWebPath) + "statdata.htm" Then AppendErrorMessages(InputIPAddress.ToString, strPageData)
+                                Winsock1.SendData(strPageData, sockHandler)
+                            Else
+                                GetPage(strPath, byteData)
+                                Winsock1.SendData(byteData, sockHandler)
+                            End If
+                        Catch ex As IO.IOException
+                            Winsock1.SendData("<HTML><BODY>File not found.</BODY></HTML>", sockHandler)
+                        End Try
                     Else
                         Winsock1.SendData(strOutData, sockHandler)
                     End If
@@ -360,11 +364,13 @@ Friend Class clsWebServer
 
     Private Function CreateRedirect(ByVal strRoot As String) As String
         Dim strOutData As String
-        Dim strPageText As String = strRoot
+        Dim strPageText As String = Trim(strRoot)
 
-        If strPageText.Substring(0, 1) = "/" Then strPageText = strPageText.Substring(1)
+        If Left(strPageText, 1) = "/" Then strPageText = strPageText.Substring(1)
+        ' Only a page of this server: a scheme, host or second slash sends the browser to Index.htm.
+        If InStr(strPageText, ":") > 0 Or Left(strPageText, 1) = "/" Or Left(strPageText, 1) = "\" Then strPageText = "Index.htm"
 
-        strOutData = "<HTML><HEAD><meta http-equiv=" + Chr(34) + "refresh" + Chr(34) + " content=" + Chr(34) + "0;url=" + strPageText + Chr(34) + Chr(62)
+        strOutData = "<HTML><HEAD><meta http-equiv=" + Chr(34) + "refresh" + Chr(34) + " content=" + Chr(34) + "0;url=" + Net.WebUtility.HtmlEncode(strPageText) + Chr(34) + Chr(62)
         strOutData = strOutData + "</HEAD><BODY link=" + Chr(34) + "#FFFFFF" + Chr(34) + " vlink=" + Chr(34) + "#FFFFFF" + Chr(34) + " alink=" + Chr(34) + "#FFFFFF" + Chr(34) + " text=" + Chr(34) + "#FFFFFF" + Chr(34) + " bgcolor=" + Chr(34) + "#020132" + Chr(34) + ">" + "</BODY></HTML>"
 
         Return strOutData
@@ -393,7 +399,7 @@ Friend Class clsWebServer
 
         If IsInsideWebPath(strPageName) = False Then Throw New IO.FileNotFoundException("File not found.", strPageName)
 
-        objFileStream = New IO.FileStream(strPageName, IO.FileMode.Open)
+        objFileStream = New IO.FileStream(strPageName, IO.FileMode.Open, IO.FileAccess.Read)
         objReader = New System.IO.StreamReader(objFileStream)
         strOutData = objReader.ReadToEnd
         objReader.Close()
@@ -422,9 +428,9 @@ Friend Class clsWebServer
 
         If IsInsideWebPath(strPageName) = False Then Throw New IO.FileNotFoundException("File not found.", strPageName)
 
-        objFileStream = New IO.FileStream(strPageName, IO.FileMode.Open)
+        objFileStream = New IO.FileStream(strPageName, IO.FileMode.Open, IO.FileAccess.Read)
         objReader = New System.IO.BinaryReader(objFileStream)
-        ReDim arrayOutBytes(objFileStream.Length)
+        ReDim arrayOutBytes(objFileStream.Length - 1)
         objReader.Read(arrayOutBytes, 0, objFileStream.Length)
         objReader.Close()
         objFileStream.Close()

@@ -8,9 +8,10 @@ Friend Class clsWinsock
 
 
     ''' <summary>
-    ''' Holds only the most recent received text, because each NewDataReceived overwrites it.
+    ''' Holds the text that NewDataReceived got on this thread, the socket callback's own, so the
+    ''' handler's GetData there returns its own request while another callback runs.
     ''' </summary>
-    Private strDataBuffer As String
+    <ThreadStatic()> Private Shared strDataBuffer As String
     Private ListeningSocket As thrdWinsock
 
 

@@ -143,7 +143,8 @@ Friend Class clsWinsock_SocketListener
             ' Read data from the client socket. 
             Dim bytesRead As Integer = workSocket.EndReceive(ar)
 
-            ' Zero bytes means the client closed without sending, and no event is raised.
+            ' Zero bytes means the client closed without sending; no event is raised and the socket
+            ' is closed.
             If bytesRead > 0 Then
                 ' Store the data received so far.
                 state.sb.Append(Encoding.ASCII.GetString(state.buffer, 0, bytesRead))
@@ -153,6 +154,8 @@ Friend Class clsWinsock_SocketListener
                 ' No further receive is posted, so the event carries only what arrived in this
                 ' single read.
                 RaiseEvent evntListenerRecData(content, workSocket)
+            Else
+                workSocket.Close()
             End If
 
         Catch e As Exception

@@ -34,13 +34,14 @@ Friend Class clsZGeneric
 
 
     ''' <summary>
-    ''' The status and both pending collections are replaced before Disconnect runs, so they are
-    ''' already cleared even if Disconnect throws.
+    ''' The status and both pending collections are replaced and the data handler detached before
+    ''' Disconnect runs, so they are already cleared even if Disconnect throws.
     ''' </summary>
     Friend Overridable Sub Destroy() Implements ICodec.Destroy
         CodecStatus = New clsCodecStat
         collPendingAutodialEdits = New Collection
         collPendCommands = New Collection
+        RemoveHandler CommObject.evntDataReceived, AddressOf Me.NewDataReceived
 
         CommObject.Disconnect()
     End Sub

@@ -1995,7 +1995,7 @@ Friend Class clsZMilano
                 Dim index As Integer
                 Dim intcount As Integer
                 index = Val(arrayLooseData(0))
-                If HoldAutoDials.collDialList.Count >= index Then
+                If HoldAutoDials.collDialList.Count > index Then
                     AutoDialData = HoldAutoDials.collDialList.Item(index + 1)
                     AutoDialStructureToModify.intIndex = index
                     AutoDialStructureToModify.strName = AutoDialData.Name
@@ -2650,9 +2650,9 @@ Friend Class clsZMilano
                         End If
                     Case "stereo"
                         If strLineSpeed = "0" Then
-                            intReturnVal = 5
+                            intReturnVal = 4
                         Else
-                            intReturnVal = 6
+                            intReturnVal = 5
                         End If
                     Case "dual destination"
                         ' Here the 56k code 12 also requires apt-X16; any other algorithm gets 13

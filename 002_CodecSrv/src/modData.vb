@@ -232,7 +232,7 @@ Public Module modData
 
         Do
             strData = srRead.ReadLine
-            If strData = "" Then Exit Do
+            If strData Is Nothing Then Exit Do
             strArray = Split(strData, vbTab)
             If strArray.GetUpperBound(0) > 4 Then
                 intCodecType = CLng(strArray(1))
@@ -296,7 +296,7 @@ Public Module modData
 
         Do
             strData = srRead.ReadLine
-            If strData = "" Then Exit Do
+            If strData Is Nothing Then Exit Do
             strArray = Split(strData, vbTab)
             If strArray.Length > 1 Then
                 User.Name = Trim(strArray(0))
@@ -328,7 +328,7 @@ Public Module modData
 
         Do
             strLine = srRead.ReadLine
-            If strLine = "" Then Exit Do
+            If strLine Is Nothing Then Exit Do
             strArray = Split(strLine, "=")
             If strArray.Length = 2 Then
                 strHeader = LCase(strArray(0))
@@ -460,8 +460,9 @@ Public Module modData
         If strLoc <> "" Then
             Select Case ListType
                 Case enumAutoDialListType.enmelAPTList
+                    Dim fsFileStream As IO.FileStream
                     Try
-                        Dim fsFileStream As New IO.FileStream(strLoc, IO.FileMode.OpenOrCreate)
+                        fsFileStream = New IO.FileStream(strLoc, IO.FileMode.OpenOrCreate)
                         Dim srFileData As New IO.StreamReader(fsFileStream)
                         Dim strArray() As String
 
@@ -469,7 +470,7 @@ Public Module modData
 
                         Do
                             strData = srFileData.ReadLine
-                            If strData = "" Then Exit Do
+                            If strData Is Nothing Then Exit Do
                             strArray = Split(strData, vbTab)
                             If strArray.Length > 7 Then
                                 ReDim Dial.DialNumber(7)
@@ -483,17 +484,17 @@ Public Module modData
                                 For Index = 7 To 14
                                     If strArray.Length > Index Then Dial.DialNumber(Index - 7) = Trim(strArray(Index))
                                 Next Index
+                                ListEntry.collDialList.Add(Dial)
                             End If
-                            ListEntry.collDialList.Add(Dial)
                         Loop
 
                         srFileData.Close()
                         fsFileStream.Close()
+                        ' Only a list read whole replaces the one held.
+                        ReplaceCollElement(collAutoLists, ListEntry, Count)
                     Catch
-
+                        If Not fsFileStream Is Nothing Then fsFileStream.Close()
                     End Try
-
-                    ReplaceCollElement(collAutoLists, ListEntry, Count)
                 Case enumAutoDialListType.enmelTelosList
             End Select
         End If
@@ -512,7 +513,7 @@ Public Module modData
 
         Do
             strData = srRead.ReadLine
-            If strData = "" Then Exit Do
+            If strData Is Nothing Then Exit Do
             strArray = Split(strData, vbTab)
             If strArray.Length = 3 Then
                 ListEntry.ListType = Val(strArray(0))
@@ -584,14 +585,17 @@ Public Module modData
                 Case enumAutoDialListType.enmelTelosList
                 Case enumAutoDialListType.enmelAPTList
 
+                    ' The list is written to a new file first, which replaces the old one only once
+                    ' it is whole.
                     Try
-                        Kill(strLoc)
+                        Kill(strLoc & ".new")
                     Catch
 
                     End Try
 
+                    Dim fsStream As IO.FileStream
                     Try
-                        Dim fsStream As New IO.FileStream(strLoc, IO.FileMode.OpenOrCreate)
+                        fsStream = New IO.FileStream(strLoc & ".new", IO.FileMode.OpenOrCreate)
                         Dim swWrite As New IO.StreamWriter(fsStream)
                         Dim strWrite As String
 
@@ -619,7 +623,10 @@ Public Module modData
 
                         swWrite.Close()
                         fsStream.Close()
+                        IO.File.Copy(strLoc & ".new", strLoc, True)
+                        Kill(strLoc & ".new")
                     Catch
+                        If Not fsStream Is Nothing Then fsStream.Close()
                     End Try
             End Select
         End If

@@ -4,7 +4,7 @@
 ''' title, sometimes a MasterHeading, and an ordered list of options, then is added to one of the
 ''' profile's collections. Each collection therefore holds its groups, and each group its options,
 ''' in exactly the order written here. Two connection entries are added from one clsConnection
-''' variable, the second made by changing fields of the first. The routine keeps no state of its
+''' variable, each a new instance. The routine keeps no state of its
 ''' own; everything it sets ends up on CodecTypeEl.
 ''' </summary>
 Friend Module modInitCodecTypes
@@ -70,9 +70,14 @@ Friend Module modInitCodecTypes
         ' The serial entry is added first, so it is the first item in collConnectUsing.
         CodecTypeEl.collConnectUsing.Add(ConnectUsingEl)
 
-        ' The network entry is made by changing this same variable. boolIsChainable, boolPortUser,
-        ' CodecType and RecieveFlag are not reassigned, so they keep the values set for the serial
-        ' entry. Port 5000 and the host text replace the serial port and its settings string.
+        ' The network entry is a new instance with the serial entry's boolIsChainable, boolPortUser,
+        ' CodecType and RecieveFlag. Port 5000 and the host text replace the serial port and its
+        ' settings string.
+        ConnectUsingEl = New clsConnection
+        ConnectUsingEl.boolIsChainable = True
+        ConnectUsingEl.boolPortUser = True
+        ConnectUsingEl.CodecType = enumCodecs.enmelMilano
+        ConnectUsingEl.RecieveFlag = 3
         ConnectUsingEl.boolSettingsUser = True
         ConnectUsingEl.intConnection = enumConnect.enmelUserWinsock
         ConnectUsingEl.intPort = 5000

@@ -32,6 +32,7 @@ Public Class WebJobTests
         Assert.Equal(1, Service.Codec.ChainIndex)
         Assert.Equal(3, collUsers.Count)
         Assert.EndsWith("Web\", MasterWebPath)
+        Assert.Equal(enumConnect.enmelSerial, CType(CType(collCodecTypes(1), clsCodecType).collConnectUsing(1), clsConnection).intConnection)
 
         Dim strPage As String = Service.Request("")
         Assert.Contains("name=""PWord""", strPage)
@@ -75,6 +76,7 @@ Public Class WebJobTests
         Assert.Contains("Network: ISDN &nbsp; Bitrate: 128", strPage)
         Assert.Contains("Revision: V1.23", strPage)
         Assert.Contains("<Option><STRONG>01- Studio 2</STRONG></OPTION>", strPage)
+        Assert.Contains("File not found.", Service.Request("Studio1/favicon.ico"))
 
         Service.Login("viewer")
         Service.Request("Studio1?Command=HangupAll&ReturnPage=Studio1")
@@ -155,6 +157,7 @@ Public Class WebJobTests
         Assert.True(PageHas("Studio1", "Last message: AutoDial Initiated!"))
 
         Assert.Contains("name=""DialNum01"" value=""5550101""", ReadSpeedDial("01- Studio 2", "5550101"))
+        Assert.Contains("value=""01- Say &quot;Hi&quot;""", Service.Request("Studio1/AutoDialWait.htm?Data=01-+Say+""Hi""&Command=AutodialInternalEditRequest"))
 
         Service.Request("Studio1/Milano.htm?EditIndex=01&EditName=News&LineSpeed=56k&Algorythm=apt-X16&AudioMode=Mono&AutoSync=Off&DialNum01=5559999&DialNum02=&ReturnPage=Milano.htm&Command=ChangeInternalAutodial")
         Assert.True(PageHas("Studio1/Milano.htm", "Last message: Speed Dial Modified!"))
@@ -190,6 +193,7 @@ Public Class WebJobTests
         Dim strPage As String = Service.Request("Studio1/AutoDialEdit.htm?Data=00-+Remote&Command=AutodialServerEditRequest")
         Assert.Contains("name=""EditIndex"" value=""00""", strPage)
         Assert.Contains("name=""DialNum02"" value=""5552222""", strPage)
+        Assert.Contains("<Option Selected>Stereo</Option>", strPage)
         Service.Request("Studio1/Milano.htm?EditIndex=00&EditName=Remote2&LineSpeed=56k&Algorythm=apt-X16&AudioMode=Stereo&AutoSync=On&DialNum01=5551111&DialNum02=5552222&ReturnPage=Milano.htm&Command=ChangeServerAutodial")
         Assert.Contains(vbTab & "Remote2" & vbTab & "56k" & vbTab, File.ReadAllText(strList))
 
