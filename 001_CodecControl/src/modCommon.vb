@@ -161,7 +161,7 @@ Module modCommon
         sReader.Close()
         filFile.Close()
         If Not blnFoundAPT = True Then
-            filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+            filFile = New FileStream(fileListLocations, FileMode.Append)
             Dim sWriter As StreamWriter = New StreamWriter(filFile)
             strReadLine = "0" & vbTab & "(APT)" & vbTab & Trim(strAutoDialPath)
             sWriter.WriteLine(strReadLine)

@@ -63,10 +63,11 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub FirstStartCreatesTheFilesAndFillsTheWindow()
+        File.WriteAllText(Path.Combine(strFolder, "ListLocation.txt"), "1" & vbTab & "(Telos)" & vbTab & "Telos.txt" & vbCrLf)
         Dim frm As frmStart = OpenMainWindow()
 
         Assert.Equal(strFolder, FileLocation)
-        Assert.Equal("0" & vbTab & "(APT)" & vbTab & strFolder & "\APTAutoDial.txt", ReadLines("ListLocation.txt").Single())
+        Assert.Equal({"1" & vbTab & "(Telos)" & vbTab & "Telos.txt", "0" & vbTab & "(APT)" & vbTab & strFolder & "\APTAutoDial.txt"}, ReadLines("ListLocation.txt"))
         Assert.Empty(ReadLines("Codecs.txt"))
         Dim arrayAdmin() As String = Split(ReadLines("Security.txt").Single(), vbTab)
         Assert.Equal({"Admin", "Admin", "0"}, {arrayAdmin(0), PassDecode(arrayAdmin(1)), arrayAdmin(2)})
