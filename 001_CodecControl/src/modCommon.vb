@@ -39,24 +39,24 @@ Module modCommon
     End Structure
     'Password encode function
     Friend Function PassEncode(ByVal Password As String) As String
-        Dim kk, jjj As Integer
+        Dim StringIndex, intSeed As Integer
         Dim tempPass As String
-        jjj = Microsoft.VisualBasic.Second(Now)
-        jjj = jjj + 60
-        tempPass = Chr(jjj)
-        For kk = 1 To Len(Password)
-            tempPass = tempPass + Chr(Asc(Mid(Password, kk, 1)) + jjj)
-        Next kk
+        intSeed = Microsoft.VisualBasic.Second(Now)
+        intSeed = intSeed + 60
+        tempPass = Chr(intSeed)
+        For StringIndex = 1 To Len(Password)
+            tempPass = tempPass + Chr(Asc(Mid(Password, StringIndex, 1)) + intSeed)
+        Next StringIndex
         PassEncode = tempPass
     End Function
     'Password Decode Function
     Friend Function PassDecode(ByVal Password As String) As String
-        Dim kk, JJJ As Integer
+        Dim StringIndex, intSeed As Integer
         Dim tempPass As String
-        JJJ = Asc(Microsoft.VisualBasic.Left(Password, 1))
-        For kk = 2 To Len(Password)
-            tempPass = tempPass + Chr(Asc(Mid(Password, kk, 1)) - JJJ)
-        Next kk
+        intSeed = Asc(Microsoft.VisualBasic.Left(Password, 1))
+        For StringIndex = 2 To Len(Password)
+            tempPass = tempPass + Chr(Asc(Mid(Password, StringIndex, 1)) - intSeed)
+        Next StringIndex
         PassDecode = tempPass
     End Function
     'Validate Codec
@@ -118,7 +118,7 @@ Module modCommon
         Dim User As structUserBase
         Dim filFile As FileStream
         Dim sReader As StreamReader
-        Dim fileListLocations As String
+        Dim strFilePath As String
         Dim blnFoundAPT As Boolean
         Dim LisTypes As enumAutoDialListType
         Dim LisTypeHolder As structAutoDials
@@ -127,8 +127,8 @@ Module modCommon
         Users = New Collection
 
         'Check whether the files exist
-        fileListLocations = strMasterPath & "Codecs.txt"
-        filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+        strFilePath = strMasterPath & "Codecs.txt"
+        filFile = New FileStream(strFilePath, FileMode.OpenOrCreate)
         sReader = New StreamReader(filFile)
         sReader.Close()
         filFile.Close()
@@ -137,8 +137,8 @@ Module modCommon
         sReader.Close()
         filFile.Close()
 
-        fileListLocations = strMasterPath & "ListLocation.txt"
-        filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+        strFilePath = strMasterPath & "ListLocation.txt"
+        filFile = New FileStream(strFilePath, FileMode.OpenOrCreate)
         sReader = New StreamReader(filFile)
         blnFoundAPT = False
         Do
@@ -161,7 +161,7 @@ Module modCommon
         sReader.Close()
         filFile.Close()
         If Not blnFoundAPT = True Then
-            filFile = New FileStream(fileListLocations, FileMode.Append)
+            filFile = New FileStream(strFilePath, FileMode.Append)
             Dim sWriter As StreamWriter = New StreamWriter(filFile)
             strReadLine = "0" & vbTab & "(APT)" & vbTab & Trim(strAutoDialPath)
             sWriter.WriteLine(strReadLine)
@@ -170,8 +170,8 @@ Module modCommon
 
 
         'Create and fill the users if it does not exist
-        fileListLocations = strMasterPath & "Security.txt"
-        filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+        strFilePath = strMasterPath & "Security.txt"
+        filFile = New FileStream(strFilePath, FileMode.OpenOrCreate)
         sReader = New StreamReader(filFile)
         Do
             'Keep reading until blank
@@ -196,7 +196,7 @@ Module modCommon
 
         'If there aren't any users then store an admin user in to the location file
         If Users.Count = 0 Then
-            filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+            filFile = New FileStream(strFilePath, FileMode.OpenOrCreate)
             Dim sWriter As StreamWriter = New StreamWriter(filFile)
             strReadLine = "Admin" & vbTab & PassEncode("Admin") & vbTab & "0"
             sWriter.WriteLine(strReadLine)
@@ -206,11 +206,11 @@ Module modCommon
         End If
 
         'Create and basic fill user options if the file does not exist
-        fileListLocations = strMasterPath & "UserOptions.txt"
+        strFilePath = strMasterPath & "UserOptions.txt"
         Dim strLoc As String
-        strLoc = RetrieveUserOptions(fileListLocations)
+        strLoc = RetrieveUserOptions(strFilePath)
         If strLoc = "" Then
-            filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+            filFile = New FileStream(strFilePath, FileMode.OpenOrCreate)
             Dim sWriter As StreamWriter = New StreamWriter(filFile)
             strReadLine = "WebPageDirectory=" & strWebPath
             sWriter.WriteLine(strReadLine)
@@ -224,15 +224,13 @@ Module modCommon
     End Sub
     'Load all of the user options
     Friend Function RetrieveUserOptions(ByVal strUserPath As String) As String
-        Dim fileListLocations As String
         Dim strLoc As String
         Dim strSplitter() As String
         Dim sReader As StreamReader
         Dim filFile As FileStream
         Dim strReadLine As String
         Dim strWebLocation As String
-        fileListLocations = strUserPath
-        filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+        filFile = New FileStream(strUserPath, FileMode.OpenOrCreate)
         sReader = New StreamReader(filFile)
         Do
             'Keep reading until blank
@@ -270,7 +268,6 @@ Module modCommon
     Friend Sub FillCodecs(ByVal strCodecListPath As String)
         Dim filFile As FileStream
         Dim sReader As StreamReader
-        Dim fileListLocations As String
         Dim strReadLine As String
         Dim strSplitter() As String
         Dim itemValue As System.Windows.Forms.ListViewItem
@@ -278,8 +275,7 @@ Module modCommon
         Dim strConnValue As String
 
         'Basic file setup
-        fileListLocations = strCodecListPath
-        filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+        filFile = New FileStream(strCodecListPath, FileMode.OpenOrCreate)
         sReader = New StreamReader(filFile)
         'Keep reading the file until blank
         frmMain.lboxcodecs.Items.Clear()
@@ -335,13 +331,11 @@ Module modCommon
     Friend Sub FillUsers(ByVal strUserListPath As String)
         Dim filFile As FileStream
         Dim sReader As StreamReader
-        Dim fileListLocations As String
         Dim strReadLine As String
         Dim strSplitter() As String
         Dim itemValue As System.Windows.Forms.ListViewItem
         'Basic file setup
-        fileListLocations = strUserListPath
-        filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+        filFile = New FileStream(strUserListPath, FileMode.OpenOrCreate)
         sReader = New StreamReader(filFile)
         'Keep reading the file until blank
         frmMain.LViewUsers.Items.Clear()
@@ -374,7 +368,7 @@ Module modCommon
         filFile.Close()
         If frmMain.LViewUsers.Items.Count = 0 Then
             'Store the admin when there is no one in the file
-            filFile = New FileStream(fileListLocations, FileMode.OpenOrCreate)
+            filFile = New FileStream(strUserListPath, FileMode.OpenOrCreate)
             Dim sWriter As StreamWriter = New StreamWriter(filFile)
             Dim strTemp As String
             strTemp = "Admin" & vbTab & PassEncode("Admin") & vbTab & "0"
@@ -452,7 +446,7 @@ Module modCommon
         End Try
 
         'Variables up the yazoo
-        Dim CodecTypeValue As modCommon.enumUserRights
+        Dim RightsValue As modCommon.enumUserRights
         Dim itemValue As System.Windows.Forms.ListViewItem
         Dim strSecType As String
         filFile = New FileStream(strUserListPath, FileMode.OpenOrCreate)
@@ -463,15 +457,15 @@ Module modCommon
             strSecType = LCase(itemValue.SubItems(1).Text)
             Select Case strSecType
                 Case "full control"
-                    CodecTypeValue = enumUserRights.enmelFullControl
+                    RightsValue = enumUserRights.enmelFullControl
                 Case "dial/hangup only"
-                    CodecTypeValue = enumUserRights.enmelDialHangupOnly
+                    RightsValue = enumUserRights.enmelDialHangupOnly
                 Case "view only"
-                    CodecTypeValue = enumUserRights.enmelViewOnly
+                    RightsValue = enumUserRights.enmelViewOnly
                 Case Else
-                    CodecTypeValue = enumUserRights.enmelFullControl
+                    RightsValue = enumUserRights.enmelFullControl
             End Select
-            strTemp = itemValue.Text & vbTab & PassEncode(itemValue.SubItems(2).Text) & vbTab & Trim(Str(CodecTypeValue))
+            strTemp = itemValue.Text & vbTab & PassEncode(itemValue.SubItems(2).Text) & vbTab & Trim(Str(RightsValue))
             sWriter.WriteLine(strTemp)
         Next
         sWriter.Close()
