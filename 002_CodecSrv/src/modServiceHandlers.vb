@@ -8,7 +8,7 @@ Module modServiceHandlers
     ''' the steps after the failing one.
     ''' </summary>
     Friend Sub ServiceStart(ByVal args() As String)
-        On Error GoTo Handleboolirr
+        On Error GoTo ErrorHandler
         Dim strTest As String
         Dim strConfigFilePath As String
 
@@ -63,7 +63,7 @@ Module modServiceHandlers
 
         ClientMaster = New clsWebServer
         Exit Sub
-Handleboolirr:
+ErrorHandler:
         Throw Err.GetException()
     End Sub
 
