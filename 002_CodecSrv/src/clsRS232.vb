@@ -241,7 +241,6 @@ Public Class clsRS232
         Dim bWriting As Boolean, lWait As Integer
         Dim lEvent As enumEventMasks
         Dim lOver As OVERLAPPED
-        Dim boolContinue As Boolean = True
 
         'Sets up the event manager. We want manual reset and to return
         'when a character is written to the input buffer
@@ -277,7 +276,7 @@ Public Class clsRS232
                         Throw New ApplicationException("Error Creating Reader Thread!")
                     End Try
 
-                ElseIf boolResetReadWait = boolContinue Then
+                ElseIf boolResetReadWait = True Then
 
                     'Read wait toggled on read / write thread, sync threads
                     boolResetReadWait = False
@@ -359,13 +358,12 @@ Public Class clsRS232
     ''' </summary>
     Private Sub ReadWriteData()
 
-        Dim boolContinue As Boolean = True
         ReadWriteThreadIsAlive = True
 
         Do
 
-            'Read data at semaphore flag boolContinue = true 
-            If boolReadFlag = boolContinue Then
+            'Read data at semaphore flag boolReadFlag = true
+            If boolReadFlag = True Then
                 ' The flag is cleared before reading, so an event that arrives during the read
                 ' sets it again and causes another pass.
                 boolReadFlag = False
@@ -375,14 +373,14 @@ Public Class clsRS232
             'Halt thread at loop end to avoid 100% CPU use
             Sleep(100)
 
-            'Write data at semaphore flag boolContinue = true 
-            If boolWriteFlag = boolContinue Then
+            'Write data at semaphore flag boolWriteFlag = true
+            If boolWriteFlag = True Then
                 boolWriteFlag = False
                 WriteAll()
             End If
 
             'Reset read / write thread
-            If ReadWriteThreadCancel = boolContinue Then
+            If ReadWriteThreadCancel = True Then
 
                 ' The cancel flag is cleared on exit, so a worker started later by StartReadWrite
                 ' does not stop at once.
@@ -405,10 +403,9 @@ Public Class clsRS232
 
         Dim lRead As Long
         Dim timeEnd As DateTime
-        Dim boolContinue As Boolean = True
 
         'Ensure no WriteAll() operation is in progress
-        If boolCommandInProgress = boolContinue Then
+        If boolCommandInProgress = True Then
             timeEnd = Now()
             While (DateDiff(DateInterval.Second, timeEnd, Now()) <= 5)
                 If boolCommandInProgress = False Then
@@ -569,10 +566,9 @@ Public Class clsRS232
 
         Dim timeEnd As DateTime
         Dim lCount As Long
-        Dim boolContinue As Boolean = True
 
         'ensure no ReadAll() operation in progress
-        If boolCommandInProgress = boolContinue Then
+        If boolCommandInProgress = True Then
             timeEnd = Now()
             While (DateDiff(DateInterval.Second, timeEnd, Now()) <= 5)
                 If boolCommandInProgress = False Then

@@ -129,12 +129,10 @@ lErrors:
 
     ' --- Public routine for sending data directly to the serial device
     Friend Sub SendData(ByVal strData As String) Implements ICommunicator.SendData
-        Dim blnPortOpen As Boolean = True
-
         Try
             ' Data is written only while the port is open; otherwise, or if the write throws, it
             ' is silently dropped.
-            If SerialDevice.PortOpen = blnPortOpen Then
+            If SerialDevice.PortOpen = True Then
                 Try
                     SerialDevice.OutPut = strData
                 Catch ex As Exception
@@ -161,10 +159,8 @@ lErrors:
 
     ' --- Public routine for closing the serial port
     Friend Sub Disconnect() Implements ICommunicator.Disconnect
-        Dim blnPortOpen As Boolean = True
-
         Try
-            If SerialDevice.PortOpen = blnPortOpen Then
+            If SerialDevice.PortOpen = True Then
                 SerialDevice.PortOpen = False
             End If
         Catch ex As Exception
@@ -174,7 +170,6 @@ lErrors:
     ' --- This routine is used to handle any codec information that is being fed back to the codecserver
     Friend Sub AnalyzeBuffer() Implements ICommunicator.AnalyzeReceivedData
         Dim blnIsTerminated As Boolean
-        Dim blnFlag As Boolean = True
         Dim strSplitTerm As String
         Dim strSplitLeft As String
         Dim strRemainder As String
@@ -193,7 +188,7 @@ lErrors:
 
         ' Chainable lines carry several codecs, so replies are split and routed by codec ID;
         ' otherwise everything is filed under codec 0.
-        If Commdata.boolIsChainable = blnFlag Then
+        If Commdata.boolIsChainable = True Then
             Select Case Commdata.CodecType
                 Case enmelMilano
                     strSplitTerm = Chr(2)

@@ -21,9 +21,7 @@ Public Class clsStatusCount
         End Get
         ' --- Lets caller set the timer to enabled/disabled
         Set(ByVal Value As Boolean)
-            Dim blnFlag As Boolean = True
-
-            If Value = blnFlag Then
+            If Value = True Then
                 timStatus.Enabled = True
             Else
                 timStatus.Stop()

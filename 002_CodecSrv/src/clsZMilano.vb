@@ -266,7 +266,6 @@ Friend Class clsZMilano
     ''' every 28 polls.
     ''' </summary>
     Friend Overrides Sub StatOccurred()
-        Const boolFirstTimeMade As Boolean = True
         If Not boolFirstEmbeddedOccurred Then
             boolFirstEmbeddedOccurred = True
             Exit Sub
@@ -276,7 +275,7 @@ Friend Class clsZMilano
             boolFirstRequest = True
             CommObject.SendData(strCommandStart & strChainNumber & "000000" & strCommandSendEnd)
         Else
-            If boolTogglePoll = boolFirstTimeMade Then
+            If boolTogglePoll = True Then
                 CommObject.SendData(strCommandSendStart & strChainNumber & "001000" & strCommandSendEnd)
             Else
                 ' Advances to the next read code, wrapping from the last one back to the first.
@@ -299,7 +298,6 @@ Friend Class clsZMilano
     ''' change.
     ''' </summary>
     Friend Overrides Sub AnalyzeCodecSerialData()
-        Const booleanTrueBoolean As Boolean = True
         Dim arrayIncomingData() As String
         arrayIncomingData = Split(CommObject.Item(Me.intChainInstance), ChrW(3))
         For Each strHandle As String In arrayIncomingData
@@ -346,37 +344,37 @@ Friend Class clsZMilano
                     ' CheckResponseAnnouncements delivers it to every client holding a pending
                     ' command with this code.
                     Case 2
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(2, "Rebooting Milano!")
                         Else
                             CheckResponseAnnouncements(2, "Milano Reboot Failed!")
                         End If
                     Case 3
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(3, "Manual Dial Initiated!")
                         Else
                             CheckResponseAnnouncements(3, "Manual Dial Initiation Failed!")
                         End If
                     Case 4
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(4, "AutoDial Initiated!")
                         Else
                             CheckResponseAnnouncements(4, "AutoDial Initiation Failed!")
                         End If
                     Case 5
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(5, "Hanging Up Single Line!")
                         Else
                             CheckResponseAnnouncements(5, "Hang Up Of Single Line Failed!")
                         End If
                     Case 6
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(6, "Hanging Up All Lines!")
                         Else
                             CheckResponseAnnouncements(6, "Hang Up of All Lines Failed!")
                         End If
                     Case 7
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(7, "Changed Network Mode!")
                         Else
                             CheckResponseAnnouncements(7, "Changing Network Mode Failed!")
@@ -385,7 +383,7 @@ Friend Class clsZMilano
                     Case 8
                         FillEmbeddedSettings(strHandle)
                     Case 9
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(9, "Changed Embedded Settings!")
                         Else
                             CheckResponseAnnouncements(9, "Change Embedded Settings Failed!")
@@ -399,7 +397,7 @@ Friend Class clsZMilano
                             CodecStatus.arrayDataSettings(9).strValue = strSering
                         End If
                     Case 11
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(11, "Changed Remote Status Inputs Settings!")
                         Else
                             CheckResponseAnnouncements(11, "Change Remote Status Inputs Settings Failed!")
@@ -420,7 +418,7 @@ Friend Class clsZMilano
                         End If
                         CodecStatus.arrayDataSettings(11).strValue = Str(Val(Mid(strHandle, 11, 2)))
                     Case 13
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(13, "Changed SpeedDial Redial Settings!")
                         Else
                             CheckResponseAnnouncements(13, "Change SpeedDial Redial Settings Failed!")
@@ -437,7 +435,7 @@ Friend Class clsZMilano
                             CodecStatus.arrayCodecAutodialNames = Split(strNames, ChrW(13))
                         End If
                     Case 15
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(15, "All SpeedDials Have Been Cleared!")
                         Else
                             CheckResponseAnnouncements(15, "SpeedDial Clear Failed!")
@@ -510,7 +508,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 17
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(17, "Speed Dial Modified!")
                         Else
                             CheckResponseAnnouncements(17, "Speed Dial Modification Failed!")
@@ -528,7 +526,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 19
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(19, "Imux Mode Changed!")
                         Else
                             CheckResponseAnnouncements(19, "Imux Mode Change Failed!")
@@ -557,7 +555,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 21
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(21, "Line Speeds Changed!")
                         Else
                             CheckResponseAnnouncements(21, "Line Speed Change Failed!")
@@ -569,7 +567,7 @@ Friend Class clsZMilano
                             CodecStatus.arrayDataSettings(13).strValue = Trim(Str(Val(strHandle.Substring(9, 2))))
                         End If
                     Case 23
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(23, "Dial Timeout Changed!")
                         Else
                             CheckResponseAnnouncements(23, "Dial Timeout Change Failed!")
@@ -579,7 +577,7 @@ Friend Class clsZMilano
                         ' writes eight CR-separated values into the eight lines.
                         FillLineNumbers(strHandle, False)
                     Case 25
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(25, "Line Numbers Changed Successfully!")
                         Else
                             CheckResponseAnnouncements(25, "Line Numbers Change Failed!")
@@ -587,7 +585,7 @@ Friend Class clsZMilano
                     Case 26
                         FillLineNumbers(strHandle, True)
                     Case 27
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(27, "Spid Numbers Changed Successfully!")
                         Else
                             CheckResponseAnnouncements(27, "Spid Numbers Change Failed!")
@@ -605,7 +603,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 29
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(29, "Changed Send Calling Number Setting!")
                         Else
                             CheckResponseAnnouncements(29, "Change Send Calling Number Setting Failed!")
@@ -627,7 +625,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 31
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(31, "Changed Compression Algorythm!")
                         Else
                             CheckResponseAnnouncements(31, "Change Compression Algorythm Failed!")
@@ -647,7 +645,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 33
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(33, "Changed Audio Mode!")
                         Else
                             CheckResponseAnnouncements(33, "Change Audio Mode Failed!")
@@ -669,7 +667,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 35
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(35, "Loopback Mode Changed!")
                         Else
                             CheckResponseAnnouncements(35, "Loopback Mode Change Failed!")
@@ -687,7 +685,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 37
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(37, "AutoSync Mode Changed!")
                         Else
                             CheckResponseAnnouncements(37, "AutoSync Mode Change Failed!")
@@ -703,7 +701,7 @@ Friend Class clsZMilano
                             End If
                         End If
                     Case 39
-                        If NoErrorsOccurred = booleanTrueBoolean Then
+                        If NoErrorsOccurred = True Then
                             CheckResponseAnnouncements(39, "AutoSetup Mode Changed!")
                         Else
                             CheckResponseAnnouncements(39, "AutoSetup Mode Change Failed!")
@@ -1047,7 +1045,6 @@ Friend Class clsZMilano
     End Sub
 
     Private Sub FillLineNumbers(ByVal strData As String, ByVal boolSpids As Boolean)
-        Const boolTrueBoolean As Boolean = True
         If Len(strData) > 15 Then
             Dim arrayHandle As String()
             Dim intHolder As Integer
@@ -1065,7 +1062,7 @@ Friend Class clsZMilano
                 Dim i As Integer
                 For i = recordLow To recordHigh
                     nodeNum = nodeNum + 1
-                    If boolSpids = boolTrueBoolean Then
+                    If boolSpids = True Then
                         CodecStatus.arrayLines(nodeNum).strSpid = arrayHandle(i)
                     Else
                         CodecStatus.arrayLines(nodeNum).strLDN = arrayHandle(i)
@@ -1254,7 +1251,6 @@ Friend Class clsZMilano
         Dim tempNetSettings As structNetSettings
         Dim tempSystemSettings As structSystemSettings
 
-        Const BooleanTrueBoolean As Boolean = True
 
         Dim tempCommand As structPendCommands
         tempCommand = New structPendCommands
@@ -1350,7 +1346,7 @@ Friend Class clsZMilano
                     ' Stops at the first line whose number differs. Only that line is copied into
                     ' CodecStatus, but the command below sends all eight submitted numbers. The
                     ' SPID block works the same way.
-                    If boolLinesReceived = BooleanTrueBoolean Then
+                    If boolLinesReceived = True Then
                         Dim i As Integer
                         For i = 1 To 8
                             If .arrayLineNum(i) <> CodecStatus.arrayLines(i).strLDN Then
@@ -1362,7 +1358,7 @@ Friend Class clsZMilano
                             End If
                         Next
                     End If
-                    If boolSpidsReceived = BooleanTrueBoolean Then
+                    If boolSpidsReceived = True Then
                         Dim i As Integer
                         For i = 1 To 8
                             If .arraySpids(i) <> CodecStatus.arrayLines(i).strSpid Then
@@ -1758,7 +1754,7 @@ Friend Class clsZMilano
                         boolRedialChanged = True
                     End If
                 End If
-                If boolRedialChanged = BooleanTrueBoolean Then
+                If boolRedialChanged = True Then
                     tempCommand = Nothing
                     tempCommand.CommandNumber = 13
                     tempCommand.DateTime = Now
@@ -1935,7 +1931,6 @@ Friend Class clsZMilano
     ''' answered at most once. The input uses the same "NN-name" form.
     ''' </summary>
     Friend Overrides Sub GetPendingAutoDialEdit(ByVal strData As String, ByVal RequestIP As String, ByRef strPageData As String)
-        Const BooleanTrueBoolean As Boolean = True
         Dim arrayLooseData() As String
         arrayLooseData = Split(strData, "-")
         If arrayLooseData.Length > 1 Then
@@ -1957,7 +1952,7 @@ Friend Class clsZMilano
                     Next
                     ' x still holds the position of the match, because the loop was left with Exit
                     ' For.
-                    If boolFound = BooleanTrueBoolean Then
+                    If boolFound = True Then
                         ReplaceAutoEditData(strPageData, tempPendingAutodial)
                         collPendingEditAutodials.Remove(x)
                     End If
@@ -1973,7 +1968,6 @@ Friend Class clsZMilano
     ''' reused. In the "NN-..." input, index 0 is collection item 1.
     ''' </summary>
     Friend Overrides Sub FillServerAutoDialData(ByVal strData As String, ByRef strPageData As String)
-        Const booleanTrueBoolean As Boolean = True
         Dim AutoDialStructureToModify As structPendingEditAutodials
         ReDim AutoDialStructureToModify.DataArray(5)
         ReDim AutoDialStructureToModify.NumberArray(8)
@@ -1989,7 +1983,7 @@ Friend Class clsZMilano
                 Exit For
             End If
         Next
-        If boolFound = booleanTrueBoolean Then
+        If boolFound = True Then
             arrayLooseData = Split(strData, "-")
             If arrayLooseData.Length > 1 Then
                 Dim index As Integer
@@ -2082,7 +2076,6 @@ Friend Class clsZMilano
     ''' stored.
     ''' </summary>
     Friend Overrides Sub StoreServerAutoDial(ByVal strParam As String)
-        Const BooleanTrueBoolean As Boolean = True
         Dim AutoDialData As structAPTAutoDial
         Dim arrayOuterSplit(), arrayInnerSplit() As String
         AutoDialData.Index = -1
@@ -2135,7 +2128,7 @@ Friend Class clsZMilano
                 Exit For
             End If
         Next
-        If boolGot = BooleanTrueBoolean Then
+        If boolGot = True Then
             If AutoDialData.Index = -1 Then
                 tempCollAutos.collDialList.Add(AutoDialData)
             Else
@@ -2150,7 +2143,6 @@ Friend Class clsZMilano
     ''' writes the list back.
     ''' </summary>
     Friend Overrides Sub RemoveServerAutodial(ByVal strParam As String)
-        Const BooleanTrueBoolean As Boolean = True
         Dim AutoDialHoldingObject As structAutoDials
         Dim arrayDataHolder() As String
         arrayDataHolder = Split(strParam, "-", , vbTextCompare)
@@ -2165,7 +2157,7 @@ Friend Class clsZMilano
                     Exit For
                 End If
             Next
-            If boolHold = BooleanTrueBoolean Then
+            If boolHold = True Then
                 AutoDialHoldingObject.collDialList.Remove(index + 1)
                 WriteAutoDialList(enumAutoDialListType.enmelAPTList)
             End If
@@ -2181,7 +2173,6 @@ Friend Class clsZMilano
     ''' acknowledgements produce no client messages.
     ''' </summary>
     Friend Overrides Sub DialServerAutodial(ByVal strParam As String)
-        Const boolTrue As Boolean = True
         Dim strDatahandle As String
         Dim tempDialObject As structAutoDials
         Dim arrayDataHolder() As String
@@ -2197,7 +2188,7 @@ Friend Class clsZMilano
                     Exit For
                 End If
             Next
-            If boolHold = boolTrue Then
+            If boolHold = True Then
                 Dim DialData As structAPTAutoDial
                 Dim i As Integer
                 DialData = tempDialObject.collDialList.Item(index + 1)

@@ -534,7 +534,6 @@ Public Module modData
     End Sub
 
     Friend Function ReturnServerAutoDialNames(ByVal ListType As enumAutoDialListType) As String()
-        Dim bolControl As Boolean = True
         Dim boolSet As Boolean = False
         Dim ListEntry As structAutoDials
 
@@ -545,7 +544,7 @@ Public Module modData
             End If
         Next ListEntry
 
-        If boolSet = bolControl Then
+        If boolSet = True Then
             Select Case ListType
                 Case enumAutoDialListType.enmelAPTList
                     If ListEntry.collDialList.Count > 0 Then
