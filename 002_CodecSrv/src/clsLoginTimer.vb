@@ -41,7 +41,7 @@ Public Class clsLoginTimer
                 UserIPInfo = collAuthentIPs.Item(i)
                 UserIPInfo.Count = UserIPInfo.Count + 1
                 ' The entry is dropped on the tick that takes Count from 60 to 61.
-                If UserIPInfo.Count > 60 Then
+                If UserIPInfo.Count > MasterSecsAllow Then
                     collAuthentIPs.Remove(i)
                 Else
                     ' Stores the incremented count back at the same index.

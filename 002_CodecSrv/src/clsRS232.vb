@@ -26,13 +26,13 @@ Public Class clsRS232
     Friend Event commEvent As commEventEventHandler
 
     ''' <summary>
-    ''' A handle of -1 is the closed sentinel. Every failing or closing path in OpenComPort and
-    ''' CloseComPort puts it back to -1.
+    ''' A handle of INVALID_HANDLE_VALUE is the closed sentinel. Every failing or closing path in
+    ''' OpenComPort and CloseComPort puts it back.
     ''' </summary>
     Private Function isOpen() As Boolean
         'Gets the status of the serial port
         'Platform: All
-        If intHndlComPort <> -1 Then
+        If intHndlComPort <> INVALID_HANDLE_VALUE Then
             Return True
         Else
             Return False
@@ -79,21 +79,21 @@ Public Class clsRS232
                     lCreation, _
                     lFlagsAndAttributes, _
                     lTemplate)
-                If intHndlComPort = -1 Then
+                If intHndlComPort = INVALID_HANDLE_VALUE Then
                     Throw New ApplicationException("Port Open Failed: Create File API Failed - Port may not exist!")
                 End If
             Catch
                 ' This Catch also catches the exception thrown just above, so callers always see
-                ' this message and the handle is set back to -1.
-                intHndlComPort = -1
+                ' this message and the handle is set back to INVALID_HANDLE_VALUE.
+                intHndlComPort = INVALID_HANDLE_VALUE
                 Throw New ApplicationException("Port Open Failed: CreateFile API Failed - Port may not exist!")
             End Try
         Else
-            intHndlComPort = -1
+            intHndlComPort = INVALID_HANDLE_VALUE
             Throw New ApplicationException("Port Open Failed: Invalid Com Port")
         End If
 
-        If intHndlComPort <> -1 Then
+        If intHndlComPort <> INVALID_HANDLE_VALUE Then
 
             Try
                 ' Pending line errors are cleared and both driver buffers emptied, so no stale
@@ -206,13 +206,13 @@ Public Class clsRS232
         StopReadWrite()
         thrdMainSerial.Abort()
 
-        If intHndlComPort <> -1 Then
+        If intHndlComPort <> INVALID_HANDLE_VALUE Then
             Try
                 'Close the port
                 lReturn = CloseHandle(intHndlComPort)
                 ' The sentinel is restored before the result is checked, so isOpen reports closed
                 ' even when CloseHandle fails.
-                intHndlComPort = -1
+                intHndlComPort = INVALID_HANDLE_VALUE
                 If lReturn = 0 Then
                     strErrorMessage = ConvertAPIErr2Text(GetLastError)
                     Throw New ApplicationException("Unable to Close Serial Port!" & strErrorMessage)
@@ -221,7 +221,7 @@ Public Class clsRS232
                 Throw New ApplicationException("Error Closing Com Port!")
             End Try
 
-            intHndlComPort = -1
+            intHndlComPort = INVALID_HANDLE_VALUE
         End If
 
         'Instantiate the Collection object
@@ -246,7 +246,7 @@ Public Class clsRS232
         'when a character is written to the input buffer
         lOver.hEvent = CreateEvent(0, 1, 0, Nothing)
 
-        If lOver.hEvent <> -1 Then
+        If lOver.hEvent <> INVALID_HANDLE_VALUE Then
 
             'Initiate an overlapping event
             lReturn = WaitCommEvent(intHndlComPort, lEvent, lOver)
@@ -297,7 +297,7 @@ Public Class clsRS232
                     'when a character is written to the input buffer
                     lOver = New OVERLAPPED
                     lOver.hEvent = CreateEvent(0, 1, 0, Nothing)
-                    If lOver.hEvent = -1 Then
+                    If lOver.hEvent = INVALID_HANDLE_VALUE Then
                         Exit Sub
                     End If
 
@@ -449,7 +449,7 @@ Public Class clsRS232
         Dim lErr As Integer, lReadCount As Integer, lRead As Integer
         Dim hBuffer As GCHandle
 
-        If intHndlComPort = -1 Then
+        If intHndlComPort = INVALID_HANDLE_VALUE Then
             Throw New ApplicationException("Please initialize and open port before attempting to read Data")
         End If
 
@@ -622,7 +622,7 @@ Public Class clsRS232
         Dim lRet As Integer, lWrite As Integer, lErrors As Integer
         Dim hBuffer As GCHandle
 
-        If intHndlComPort = -1 Then
+        If intHndlComPort = INVALID_HANDLE_VALUE Then
             Throw New ApplicationException("Please initialize and open port before Sending Data")
         End If
 
@@ -678,7 +678,7 @@ Public Class clsRS232
         Const lBufferSize = &H100
 
         Dim ret As Integer
-        Dim strBuffer As New System.Text.StringBuilder(256)
+        Dim strBuffer As New System.Text.StringBuilder(lBufferSize)
 
         ret = FormatMessage(FORMAT_MESSAGE_FROM_SYSTEM, 0, lCode, 0, strBuffer, lBufferSize, 0)
 
@@ -847,12 +847,12 @@ Public Class clsRS232
         WriteOSEvent = New OVERLAPPED
 
         ReadOSEvent.hEvent = CreateEvent(0, 1, 0, Nothing)
-        If ReadOSEvent.hEvent = -1 Then
+        If ReadOSEvent.hEvent = INVALID_HANDLE_VALUE Then
             Throw New ApplicationException("Error Creating Read Event")
         End If
 
         WriteOSEvent.hEvent = CreateEvent(0, 1, 0, Nothing)
-        If WriteOSEvent.hEvent = -1 Then
+        If WriteOSEvent.hEvent = INVALID_HANDLE_VALUE Then
             Throw New ApplicationException("Error Creating Write Event")
         End If
 
@@ -1023,10 +1023,10 @@ Public Class clsRS232
 
     Dim thrdMainSerial As Thread
     ''' <summary>
-    ''' -1 is the closed sentinel tested by isOpen, OverLappedRead and OverLappedWrite; it equals
-    ''' INVALID_HANDLE_VALUE.
+    ''' INVALID_HANDLE_VALUE is the closed sentinel tested by isOpen, OverLappedRead and
+    ''' OverLappedWrite.
     ''' </summary>
-    Dim intHndlComPort As Integer = -1
+    Dim intHndlComPort As Integer = INVALID_HANDLE_VALUE
     ''' <summary>
     ''' Queue of Byte arrays. The caller's thread appends through SendData, and the worker removes
     ''' from the front in WriteAll.
