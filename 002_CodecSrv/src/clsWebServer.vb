@@ -50,13 +50,13 @@ Friend Class clsWebServer
         Dim intStartPos, intEndPos, intGetStartPos As Int32
         Dim strCommand, strData2, strDataValue, strReturnPage, strPageData, strPWord, strUserName As String
         Dim byteData() As Byte
-        Dim structPendCommand As ModData.structPendCommands
+        Dim structPendCommand As modData.structPendCommands
         Dim strFileName, strFileType, strPath, strEachElement As String
         Dim Usercodec As modData.ICodec
         Dim strOutData As String
         Dim boolOkToSend As Boolean
         Dim intPostStartPos, intPostEndPos, x As Int32
-        Dim enumRights As ModData.enumUserRights
+        Dim enumRights As modData.enumUserRights
 
         InputIPAddress = Net.IPAddress.Parse(CType(sockHandler.RemoteEndPoint, System.Net.IPEndPoint).Address.ToString)
 
@@ -152,7 +152,7 @@ Friend Class clsWebServer
                             Select Case LCase(strCommand)
                                 Case "autodialinternal"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl, ModData.enumUserRights.enmelDialHangupOnly
+                                        Case modData.enumUserRights.enmelFullControl, modData.enumUserRights.enmelDialHangupOnly
                                             If Len(strDataValue) > 2 Then
                                                 Usercodec.SetAnnouncement(InputIPAddress.ToString, "AutoDial Requested")
                                                 structPendCommand = Nothing
@@ -163,12 +163,12 @@ Friend Class clsWebServer
                                                 Usercodec.SetAnnouncement(InputIPAddress.ToString, "AutoDial Requested - " + Str(Val(strDataValue.Substring(0, 2))))
                                                 Usercodec.ActivateAutoDial(Val(strDataValue.Substring(0, 2)), InputIPAddress.ToString)
                                             End If
-                                        Case ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to dial!")
                                     End Select
                                 Case "dialline"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl, ModData.enumUserRights.enmelDialHangupOnly
+                                        Case modData.enumUserRights.enmelFullControl, modData.enumUserRights.enmelDialHangupOnly
                                             If boolDemoMode = True Then
                                                 AddErrorMessageCue(InputIPAddress.ToString, "Please contact Brightwater Labs for licensing information to gain full functionality!")
                                                 AddErrorMessageCue(InputIPAddress.ToString, "This program is running in Demo Mode.  It may not manually dial lines!")
@@ -181,12 +181,12 @@ Friend Class clsWebServer
                                                 Usercodec.collPendingCommands.Add(structPendCommand)
                                                 Usercodec.DialLine(Trim(strDataValue))
                                             End If
-                                        Case ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to dial lines!")
                                     End Select
                                 Case "hangup"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl, ModData.enumUserRights.enmelDialHangupOnly
+                                        Case modData.enumUserRights.enmelFullControl, modData.enumUserRights.enmelDialHangupOnly
                                             Usercodec.SetAnnouncement(InputIPAddress.ToString, "Hangup Line Requested")
                                             structPendCommand = Nothing
                                             If Val(Trim(strDataValue)) = 0 Then
@@ -198,12 +198,12 @@ Friend Class clsWebServer
                                             structPendCommand.RequestingIP = InputIPAddress.ToString
                                             Usercodec.collPendingCommands.Add(structPendCommand)
                                             Usercodec.DisconnectLines(Val(Trim(strDataValue)))
-                                        Case ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to hangup lines!")
                                     End Select
                                 Case "hangupall"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl, ModData.enumUserRights.enmelDialHangupOnly
+                                        Case modData.enumUserRights.enmelFullControl, modData.enumUserRights.enmelDialHangupOnly
                                             Usercodec.SetAnnouncement(InputIPAddress.ToString, "Hangup All Lines Requested")
                                             structPendCommand = Nothing
                                             structPendCommand.CommandNumber = 6
@@ -212,7 +212,7 @@ Friend Class clsWebServer
                                             Usercodec.collPendingCommands.Add(structPendCommand)
                                             Usercodec.SetAnnouncement(InputIPAddress.ToString, "Hangup All Lines Requested B")
                                             Usercodec.DisconnectLines(0)
-                                        Case ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to hangup lines!")
                                     End Select
 
@@ -222,14 +222,14 @@ Friend Class clsWebServer
                                     strOutData = CreateRedirect(Trim(strDataValue))
                                 Case "changenetworksettings"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl
+                                        Case modData.enumUserRights.enmelFullControl
                                             Usercodec.ChangeSettings(strData2, "Network", InputIPAddress.ToString)
                                         Case Else
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to change network settings!")
                                     End Select
                                 Case "changeaudiosettings"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl
+                                        Case modData.enumUserRights.enmelFullControl
                                             Usercodec.ChangeSettings(strData2, "Audio", InputIPAddress.ToString)
                                         Case Else
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to change audio settings!")
@@ -237,7 +237,7 @@ Friend Class clsWebServer
 
                                 Case "changesystemsettings"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl
+                                        Case modData.enumUserRights.enmelFullControl
                                             Usercodec.ChangeSettings(strData2, "System", InputIPAddress.ToString)
                                         Case Else
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to change system settings!")
@@ -257,21 +257,21 @@ Friend Class clsWebServer
                                     Usercodec.GetPendingAutoDialEdit(strDataValue, InputIPAddress.ToString, strOutData)
                                 Case "changeinternalautodial"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl
+                                        Case modData.enumUserRights.enmelFullControl
                                             structPendCommand = Nothing
                                             structPendCommand.CommandNumber = 17
                                             structPendCommand.DateTime = Now
                                             structPendCommand.RequestingIP = InputIPAddress.ToString
                                             Usercodec.collPendingCommands.Add(structPendCommand)
                                             Usercodec.StoreCodecAutoDial(strData2)
-                                        Case ModData.enumUserRights.enmelDialHangupOnly, ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelDialHangupOnly, modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to change autodial information!")
                                     End Select
                                 Case "changeserverautodial", "addserverautodial"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl
+                                        Case modData.enumUserRights.enmelFullControl
                                             Usercodec.StoreServerAutoDial(strData2)
-                                        Case ModData.enumUserRights.enmelDialHangupOnly, ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelDialHangupOnly, modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to change autodial information!")
                                     End Select
                                 Case "autodialservereditrequest"
@@ -286,16 +286,16 @@ Friend Class clsWebServer
                                     Usercodec.FillServerAutoDialData(strDataValue, strOutData)
                                 Case "autodialserverrequestremove"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl
+                                        Case modData.enumUserRights.enmelFullControl
                                             Usercodec.RemoveServerAutodial(strDataValue)
-                                        Case ModData.enumUserRights.enmelDialHangupOnly, ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelDialHangupOnly, modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to remove autodials!")
                                     End Select
                                 Case "autodialserverdialrequest"
                                     Select Case enumRights
-                                        Case ModData.enumUserRights.enmelFullControl, ModData.enumUserRights.enmelDialHangupOnly
+                                        Case modData.enumUserRights.enmelFullControl, modData.enumUserRights.enmelDialHangupOnly
                                             Usercodec.DialServerAutodial(strDataValue)
-                                        Case ModData.enumUserRights.enmelViewOnly
+                                        Case modData.enumUserRights.enmelViewOnly
                                             AddErrorMessageCue(InputIPAddress.ToString, "This account is not authorized to dial!")
                                     End Select
                             End Select
@@ -451,10 +451,10 @@ Friend Class clsWebServer
         Return IO.Path.GetFullPath(strPageName).ToLower().StartsWith(strBase.ToLower())
     End Function
 
-    Private Sub ReplaceDataInPage(ByRef strData As String, ByRef CodecHolder As ModData.ICodec, ByVal strReturnPage As String, ByVal strIPAdd As String)
-        Dim arrayDemoAuto() As String
+    Private Sub ReplaceDataInPage(ByRef strData As String, ByRef CodecHolder As modData.ICodec, ByVal strReturnPage As String, ByVal strIPAdd As String)
+        Dim arrayServerAutoNames() As String
         Dim LineHolder As clsLine
-        Dim TestCodec As ModData.ICodec
+        Dim TestCodec As modData.ICodec
         Dim x, intFirstCodec As Int32
         Dim strReplace, strDigitString, strData2, strEachElement As String
         Dim intIx As Integer
@@ -775,11 +775,11 @@ Friend Class clsWebServer
 
                 Try
                     If InStr(strData, "***AutodialsServer***", vbTextCompare) > 0 Then
-                        arrayDemoAuto = ReturnServerAutoDialNames(CodecHolder.StatCodec.AutoDialListType)
-                        If arrayDemoAuto.Length > 0 Then
+                        arrayServerAutoNames = ReturnServerAutoDialNames(CodecHolder.StatCodec.AutoDialListType)
+                        If arrayServerAutoNames.Length > 0 Then
                             strReplace = ""
-                            For intIx = 0 To arrayDemoAuto.Length - 1
-                                strDigitString = arrayDemoAuto(intIx)
+                            For intIx = 0 To arrayServerAutoNames.Length - 1
+                                strDigitString = arrayServerAutoNames(intIx)
                                 If Trim(strDigitString) <> "" Then
                                     strReplace = strReplace + "<Option><STRONG>" + ReturnDigitString(intIx, 2) + "- " + strDigitString + "</STRONG></OPTION>" + ControlChars.CrLf
                                 End If
@@ -800,9 +800,9 @@ Friend Class clsWebServer
     End Sub
 
     Private Function VerifyLogin(ByVal strUserName, ByVal strPassword, ByVal strIPAddress) As Boolean
-        Dim strAuthentIP As ModData.structAuthIP
+        Dim strAuthentIP As modData.structAuthIP
         Dim boolFound As Boolean
-        Dim usHolder As ModData.structUser
+        Dim usHolder As modData.structUser
         Dim i As Integer
 
         For Each usHolder In collUsers
@@ -835,9 +835,9 @@ Friend Class clsWebServer
 
     End Function
 
-    Private Function UserOK(ByVal strIPAddress As String, ByRef enmRights As ModData.enumUserRights) As Boolean
+    Private Function UserOK(ByVal strIPAddress As String, ByRef enmRights As modData.enumUserRights) As Boolean
         Dim x As Int32
-        Dim strAuthentIP As ModData.structAuthIP
+        Dim strAuthentIP As modData.structAuthIP
 
         For x = collAuthentIPs.Count To 1 Step -1
             strAuthentIP = collAuthentIPs.Item(x)
@@ -856,7 +856,7 @@ Friend Class clsWebServer
     Private Function AppendErrorMessages(ByVal strIP As String, ByRef strPageData As String)
         Dim strEachMessage As String
         Dim x As Int32
-        Dim structMessages As ModData.structMsgError
+        Dim structMessages As modData.structMsgError
 
         Try
             For x = 1 To collMessages.Count
@@ -877,7 +877,7 @@ Friend Class clsWebServer
     Friend Sub AddErrorMessageCue(ByVal strIP As String, ByVal strMessage As String)
         Dim boolFound As Boolean
         Dim X As Integer
-        Dim structMessages As ModData.structMsgError
+        Dim structMessages As modData.structMsgError
 
         Try
             For X = 1 To collMessages.Count
