@@ -392,9 +392,9 @@ Friend Class clsZMilano
                     ' sign space that Str adds, so "05" is stored as "5".
                     Case 10
                         If Len(strHandle) > 9 Then
-                            Dim strSering As String
-                            strSering = Trim(Str(Val(Mid(strHandle, 10, 2))))
-                            CodecStatus.arrayDataSettings(9).strValue = strSering
+                            Dim strSetting As String
+                            strSetting = Trim(Str(Val(Mid(strHandle, 10, 2))))
+                            CodecStatus.arrayDataSettings(9).strValue = strSetting
                         End If
                     Case 11
                         If NoErrorsOccurred = True Then
@@ -1257,7 +1257,7 @@ Friend Class clsZMilano
 
         Select Case strType
             Case "Network"
-                Dim vbahandles() As String
+                Dim arrayHandles() As String
                 Dim strHold() As String
                 Dim boolSpidsReceived As Boolean
                 Dim boolLinesReceived As Boolean
@@ -1274,9 +1274,9 @@ Friend Class clsZMilano
                 With tempNetSettings
                     ReDim .arraySpids(9)
                     ReDim .arrayLineNum(9)
-                    vbahandles = Split(strData, "&")
+                    arrayHandles = Split(strData, "&")
                     Dim strHandle As String
-                    For Each strHandle In vbahandles
+                    For Each strHandle In arrayHandles
                         strHold = Split(strHandle, "=")
                         If strHold.Length = 2 Then
                             Select Case LCase(strHold(0))
@@ -1425,13 +1425,13 @@ Friend Class clsZMilano
                     CommObject.SendData(strCommandSendStart & strChainNumber & "027" & strLen & holder & strCommandSendEnd)
                 End If
             Case "Audio"
-                Dim vbaHandles() As String
+                Dim arrayHandles() As String
                 Dim strHold() As String
                 ' Compression, audio mode, loopback and AutoSync each have their own write code
                 ' (031, 033, 035, 037) with a one-digit payload. These mirror the read codes 030
                 ' to 036 polled through collStatLoops.
-                vbaHandles = Split(strData, "&")
-                For Each holder As String In vbaHandles
+                arrayHandles = Split(strData, "&")
+                For Each holder As String In arrayHandles
                     strHold = Split(holder, "=")
                     If strHold.Length = 2 Then
                         Select Case LCase(strHold(0))
@@ -1546,16 +1546,16 @@ Friend Class clsZMilano
                     End If
                 End If
             Case "System"
-                Dim vbaHandles() As String
+                Dim arrayHandles() As String
                 Dim strHold() As String
                 Dim boolRedialChanged As Boolean
-                vbaHandles = Split(strData, "&")
+                arrayHandles = Split(strData, "&")
                 ' CompEmbed starts as "099999". Each embedded field replaces its own position with
                 ' a digit, so any 9 left afterwards means a field was missing or not recognised.
                 ' Position 1, aux data, starts at 0, so a missing aux data key means Off rather
                 ' than an error.
                 tempSystemSettings.CompEmbed = "099999"
-                For Each holder As String In vbaHandles
+                For Each holder As String In arrayHandles
                     strHold = Split(holder, "=")
                     If strHold.Length = 2 Then
                         Select Case LCase(strHold(0))
@@ -1858,16 +1858,16 @@ Friend Class clsZMilano
 
     Friend Overrides Sub DialLine(ByVal strData As String)
         If Len(strData) > 2 Then
-            Dim clsHandle() As String
+            Dim arrayHandle() As String
             ' Only the part between the first and second "_" is dialled, so "3_12_34" dials "12".
-            clsHandle = Split(strData, "_")
-            If clsHandle.Length > 1 Then
+            arrayHandle = Split(strData, "_")
+            If arrayHandle.Length > 1 Then
                 Dim lineNum As Integer
-                lineNum = Val(clsHandle(0))
+                lineNum = Val(arrayHandle(0))
                 If lineNum > 0 And lineNum < 9 Then
                     Dim strDataToSend As String
                     strDataToSend = Trim(Str(lineNum))
-                    strDataToSend = strDataToSend & clsHandle(1) & Chr(13)
+                    strDataToSend = strDataToSend & arrayHandle(1) & Chr(13)
                     Dim strLen As String
                     strLen = ReturnDigitString(Len(strDataToSend), 3)
                     strDataToSend = strCommandSendStart & strChainNumber & "003" & strLen & strDataToSend & strCommandSendEnd
@@ -1896,19 +1896,19 @@ Friend Class clsZMilano
                 strIndex = arrayLooseData(0)
                 index = Val(strIndex)
                 If index >= 0 And index < 25 Then
-                    Dim BooleanHandle As Boolean
+                    Dim boolFound As Boolean
                     Dim PendingAutoDialHandle As structPendingEditAutodials
                     ' Looks for an existing record for the same client and index, so repeated
                     ' requests do not add duplicates.
                     For Each PendingAutoDialHandle In collPendingEditAutodials
                         If PendingAutoDialHandle.RequestingIP = RequestIP And PendingAutoDialHandle.intIndex = index Then
-                            BooleanHandle = True
+                            boolFound = True
                             Exit For
                         End If
                     Next
                     ' A new record starts with empty setting and number arrays, so the page can
                     ' still be rendered if the reply has not yet arrived.
-                    If BooleanHandle = False Then
+                    If boolFound = False Then
                         ReDim PendingAutoDialHandle.DataArray(5)
                         ReDim PendingAutoDialHandle.NumberArray(8)
                         PendingAutoDialHandle.RequestingIP = RequestIP
