@@ -85,8 +85,6 @@ Friend Class clsWinsock_SocketListener
     Friend Sub StartListening(ByVal intPort As Integer, ByVal intConnections As Integer)
         Try
             ' Bind the socket to the local endpoint and listen for incoming connections.
-            Dim bytes(1024) As Byte
-
             LocalEndPoint = New IPEndPoint(ipAddress, intPort)
             sockListener = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             sockListener.Bind(LocalEndPoint)
@@ -115,8 +113,8 @@ Friend Class clsWinsock_SocketListener
             ' Wakes ExistenceLoop, which then resets the event and waits again.
             allDone.Set()
 
-            Dim listenerr As Socket = CType(ar.AsyncState, Socket)
-            Dim workSocket As Socket = listenerr.EndAccept(ar)
+            Dim listener As Socket = CType(ar.AsyncState, Socket)
+            Dim workSocket As Socket = listener.EndAccept(ar)
 
             ' Create the state object.
             Dim state As New clsWinsock_StateObject
