@@ -43,9 +43,7 @@ Public Class clsStatusCount
             lngIndex = lngIncreasing
         End SyncLock
 
-        ' The boxed number is a non-string index, so Collection looks the codec up by position,
-        ' not by key.
-        Dim objCodecInfo As ICodec = CType(collCodecs(CType(lngIndex, Object)), ICodec)
+        Dim objCodecInfo As ICodec = collCodecs(lngIndex)
         objCodecInfo.IncreaseStatCount(10)
 
     End Sub
