@@ -922,19 +922,17 @@ Friend Class clsZMilano
         ' to the payload.
         PendingEditAutoDialHolder.DataArray(4) = ReturnDigitString(GetAudioMode(PendingEditAutoDialHolder.DataArray(0), PendingEditAutoDialHolder.DataArray(1), PendingEditAutoDialHolder.DataArray(4), intNumB), 2)
         VerifyAutoDialToStore(PendingEditAutoDialHolder, intNumB)
-        Dim tempPendingAutodial As structPendingEditAutodials
-        tempPendingAutodial = PendingEditAutoDialHolder
         Dim strDataToSend As String
         ' Payload layout: two-digit index, name, CR, the setting characters, then each of the
         ' eight numbers followed by CR. This matches the fields the code 016 reply is decoded
         ' from. Example: index 3, name "News", settings "100103" and one number "1234" give
         ' 2+4+1+6+5+7 = 25 characters, so the length field is "025".
-        strDataToSend = ReturnDigitString(tempPendingAutodial.intIndex, 2) & tempPendingAutodial.strName & ChrW(13)
+        strDataToSend = ReturnDigitString(PendingEditAutoDialHolder.intIndex, 2) & PendingEditAutoDialHolder.strName & ChrW(13)
         For i = 0 To 4
-            strDataToSend = strDataToSend & tempPendingAutodial.DataArray(i)
+            strDataToSend = strDataToSend & PendingEditAutoDialHolder.DataArray(i)
         Next
         For i = 0 To 7
-            strDataToSend = strDataToSend & tempPendingAutodial.NumberArray(i) & ChrW(13)
+            strDataToSend = strDataToSend & PendingEditAutoDialHolder.NumberArray(i) & ChrW(13)
         Next
         Dim intLengthOfStream As Integer
         Dim strLengthOfStream As String
