@@ -181,7 +181,7 @@ lErrors:
         Dim intLength As Long
         Dim intCntr As Integer
         Dim blnElExists As Boolean
-        Dim strReason() As String
+        Dim strPieces() As String
         Dim strData As String
         Dim strItem As String
 
@@ -205,18 +205,18 @@ lErrors:
                         blnIsTerminated = True
                     End If
 
-                    strReason = Split(strReceivedData, strSplitLeft, -1, CompareMethod.Text)
+                    strPieces = Split(strReceivedData, strSplitLeft, -1, CompareMethod.Text)
 
                     If Not blnIsTerminated Then
-                        strRemainder = strReason(strReason.Length - 1)
-                        intLength = strReason.Length - 2
+                        strRemainder = strPieces(strPieces.Length - 1)
+                        intLength = strPieces.Length - 2
                     Else
-                        intLength = strReason.Length - 1
+                        intLength = strPieces.Length - 1
                         strRemainder = ""
                     End If
 
                     For intCntr = 0 To CInt(intLength)
-                        strItem = strReason(intCntr)
+                        strItem = strPieces(intCntr)
                         ' Pieces of four or fewer characters are dropped. A piece starting with
                         ' Chr(9) sets the codec ID from its fourth character. Other pieces reuse
                         ' the last ID seen in this call, starting at 1.
