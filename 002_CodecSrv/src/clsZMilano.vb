@@ -2323,9 +2323,9 @@ Friend Class clsZMilano
         ' Stereo. Any other digit shows a combined "Mono/Stereo" entry plus "Unknown". All other
         ' codes are decoded by DetermineAudioMode.
         If DialData.DataArray(4) = "00" Then
-            Dim strAdMon As String
-            strAdMon = DialData.DataArray(2)
-            Select Case strAdMon
+            Dim strAPTX16Mode As String
+            strAPTX16Mode = DialData.DataArray(2)
+            Select Case strAPTX16Mode
                 Case "0"
                     strSelectedOption = "<Option Selected>Mono</Option><Option>Stereo</Option><Option>Dual Destination</Option><Option>Clear Mode</Option>"
                 Case "1"
